@@ -215,7 +215,7 @@ Partial Module SOLSANOR_RI_routine
                     ' "<Valore/>" and "<Valore>".
                     pos = InStr(pos + 1, Testo, "<Valore")
                     If Mid(Testo, pos, 9) = "<Valore/>" Then
-                        pos = pos + 9
+                        pos = pos + 8
                         Des = " "
                     Else
                         pos = pos + 8

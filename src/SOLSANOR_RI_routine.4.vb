@@ -386,9 +386,7 @@ Partial Module SOLSANOR_RI_routine
             StrXML += "  </CampiStatistici>" & vbCrLf
 
             StrXML += "  <ImpostaDiSoggiorno>" & vbCrLf
-            ' The archive head's nights are still taken from DataPartenza, while its
-            ' DataDiPartenza element and its members' nights use DataPartenzaReale.
-            df = DateDiff("d", Mid(RecCli.Fields("DataArrivo").Value, 1, 4) & "/" & Mid(RecCli.Fields("DataArrivo").Value, 5, 2) & "/" & Mid(RecCli.Fields("DataArrivo").Value, 7, 2), Mid(RecCli.Fields("DataPartenza").Value, 1, 4) & "/" & Mid(RecCli.Fields("DataPartenza").Value, 5, 2) & "/" & Mid(RecCli.Fields("DataPartenza").Value, 7, 2))
+            df = DateDiff("d", Mid(RecCli.Fields("DataArrivo").Value, 1, 4) & "/" & Mid(RecCli.Fields("DataArrivo").Value, 5, 2) & "/" & Mid(RecCli.Fields("DataArrivo").Value, 7, 2), Mid(RecCli.Fields("DataPartenzaReale").Value, 1, 4) & "/" & Mid(RecCli.Fields("DataPartenzaReale").Value, 5, 2) & "/" & Mid(RecCli.Fields("DataPartenzaReale").Value, 7, 2))
             If RecCli.Fields("CodIDS").Value = TipoTassa Then
                 If df > ggTassa Then
                     df = ggTassa
