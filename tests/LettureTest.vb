@@ -6,12 +6,14 @@ Public Class LettureTest
 
     <Fact>
     Public Sub LetturaStruttureMostraQuelleDellaSoftwareHouse()
+        Dim Cartella As String = Path.Combine(Application.StartupPath, "SOLSANOR_RiceIstat")
+        Array.ForEach(Directory.GetFiles(Cartella, "ResLettStrutture_*.xml"), AddressOf File.Delete)
         Finestra.Button1.PerformClick()
         Assert.Contains("<Nome>Hotel Prova</Nome>", Finestra.TextBox4.Text)
         Assert.Contains("<Nome>Albergo Lago</Nome>", Finestra.TextBox4.Text)
         Assert.DoesNotContain("Pensione Mare", Finestra.TextBox4.Text)
         Assert.Contains("<MTO_PmsRQ>", Finestra.TextBox5.Text)
-        Assert.NotEmpty(Directory.GetFiles(Path.Combine(Application.StartupPath, "SOLSANOR_RiceIstat"), "ResLettStrutture_*.xml"))
+        Assert.Contains("<Nome>Albergo Lago</Nome>", File.ReadAllText(Directory.GetFiles(Cartella, "ResLettStrutture_*.xml").Single()))
     End Sub
 
     <Fact>

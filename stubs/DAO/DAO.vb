@@ -157,8 +157,6 @@ Public Class Fields
     Public Sub Append(Fld As Field)
         If Tabella.Esiste Then
             Tabella.Db.Comando("ALTER TABLE [" & Tabella.Name & "] ADD COLUMN " & Tabella.Colonna(Fld)).ExecuteNonQuery()
-        ElseIf Nuovi.Exists(Function(f) String.Equals(f.Name, Fld.Name, StringComparison.OrdinalIgnoreCase)) Then
-            Throw New COMException("Il campo '" & Fld.Name & "' esiste già.", &H800A0D1A)
         Else
             Nuovi.Add(Fld)
         End If
