@@ -63,7 +63,7 @@ Public Class SOLSANOR_RI_ParImp
         Dim rs2 As DAO.Recordset = Db2.OpenRecordset("Select NumeroHotel,Codice,Descrizione from VociFattura Where NumeroHotel = 1 and Reparto = 'IDS' Order by Codice;", DAO.RecordsetTypeEnum.dbOpenDynaset)
         ' Val stops at the first non-digit, so the padded item code parses alone: "12    Tassa"
         ' gives 12. The "0" entry finds no match and clears the description.
-        rs2.FindFirst("NumeroHotel = 1 and Codice = " & Val(Strings.Left(ComboBox2.Text, 4)))
+        rs2.FindFirst("NumeroHotel = 1 and Codice = " & Val(Strings.Left(ComboBox2.Text, 5)))
         If rs2.NoMatch = False Then
             TextBox5.Text = rs2.Fields("Descrizione").Value
         Else
@@ -82,7 +82,7 @@ Public Class SOLSANOR_RI_ParImp
         If Rs1.NoMatch = False Then
             TextBox2.Text = Rs1.Fields("ValImposta").Value
             TextBox3.Text = Rs1.Fields("TipoImposta").Value
-            ComboBox2.Text = Rs1.Fields("CodVoce").Value
+            ComboBox2.Text = Trim(Rs1.Fields("CodVoce").Value & Space(6 - Len(Rs1.Fields("CodVoce").Value.ToString)) & Rs1.Fields("DescVoce").Value)
             TextBox5.Text = Rs1.Fields("DescVoce").Value
         Else
             TextBox2.Text = " "

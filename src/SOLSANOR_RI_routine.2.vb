@@ -403,7 +403,9 @@ Partial Module SOLSANOR_RI_routine
 
         ' The string comparison is true only when Testo has a non-blank character.
         If Trim(Testo) > "" Then
-            stringa = Trim(Testo)
+            ' Two leading spaces give both scans a separator to stop at, so a name of one or two
+            ' words keeps its first letter and Mid never starts at 0.
+            stringa = "  " & Trim(Testo)
             pos1 = Len(stringa)
             ' A non-breaking space, Chr(160), is accepted as a separator only in this first scan.
             While Mid(stringa, pos1, 1) <> " " And Mid(stringa, pos1, 1) <> Chr(160) And pos1 > 1

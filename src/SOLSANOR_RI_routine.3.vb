@@ -41,7 +41,7 @@ Partial Module SOLSANOR_RI_routine
 
         'Costruzione e invio delle informazioni
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf
-        StrXML = StrXML & "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf
+        StrXML = StrXML & "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf
         StrXML = StrXML & "<POS>" & vbCrLf
         StrXML = StrXML & " <Source>" & vbCrLf
         ' Setup values go into the attributes unescaped, so they must not contain a double quote,
@@ -130,7 +130,7 @@ Partial Module SOLSANOR_RI_routine
         strdata1 = Mid(DataR1, 7, 4) & Mid(DataR1, 4, 2) & Mid(DataR1, 1, 2)
         strdata2 = Mid(DataR2, 7, 4) & Mid(DataR2, 4, 2) & Mid(DataR2, 1, 2)
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf
-        StrXML = StrXML & "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf
+        StrXML = StrXML & "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf
         StrXML = StrXML & "<POS>" & vbCrLf
         StrXML = StrXML & " <Source>" & vbCrLf
         StrXML = StrXML & "  <RequestorID Type = ""4"" ID = """ & IdSH & """ MessagePassword = """ & PwdSH & """/>" & vbCrLf

@@ -85,7 +85,7 @@ Partial Module SOLSANOR_RI_routine
         ' Field and setup values are inserted as they are, with no escaping. They must not contain
         ' XML markup characters such as &, < or a double quote, or the message will not parse.
         StrXML = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?>" & vbCrLf
-        StrXML += "<MTO_SchedineRQ xmlns:xs=" & Chr(34) & "http//www.w3.org/2001/XMLSchema" & Chr(34) & " xsi:schemaLocation=" & Chr(34) & "http://ws.webci.it/webci.xsd" & Chr(34) & " Version=" & Chr(34) & "1.0" & Chr(34) & " PrimaryLangID=" & Chr(34) & "it" & Chr(34) & ">" & vbCrLf
+        StrXML += "<MTO_SchedineRQ xmlns:xs=" & Chr(34) & "http://www.w3.org/2001/XMLSchema" & Chr(34) & " xmlns:xsi=" & Chr(34) & "http://www.w3.org/2001/XMLSchema-instance" & Chr(34) & " xsi:schemaLocation=" & Chr(34) & "http://ws.webci.it/webci.xsd" & Chr(34) & " Version=" & Chr(34) & "1.0" & Chr(34) & " PrimaryLangID=" & Chr(34) & "it" & Chr(34) & ">" & vbCrLf
         StrXML += "<POS>" & vbCrLf
         StrXML += " <Source>" & vbCrLf
         StrXML += "  <RequestorID Type = " & Chr(34) & "4" & Chr(34) & " ID = " & Chr(34) & IdSH & Chr(34) & " MessagePassword = " & Chr(34) & PwdSH & Chr(34) & "/>" & vbCrLf
@@ -170,15 +170,15 @@ Partial Module SOLSANOR_RI_routine
                     df = ggTassa
                 End If
                 StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" & vbCrLf
-                StrXML += "    <ValoreImpostaUnitaria>" & Chr(34) & Format(ValTassa, "0.00") & Chr(34) & "</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <ValoreImpostaUnitaria>" & Format(ValTassa, "0.00") & "</ValoreImpostaUnitaria>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 ' Ospite is closed inside each branch, so any new branch must close it as well.
                 StrXML += "</Ospite>" & vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" & Chr(34) & CodTassa(RecCli.Fields("CodIDS").Value) & Chr(34) & "</CodiceImpostaSoggiorno>" & vbCrLf
+                StrXML += "    <CodiceImpostaSoggiorno>" & CodTassa(RecCli.Fields("CodIDS").Value) & "</CodiceImpostaSoggiorno>" & vbCrLf
                 StrXML += "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 StrXML += "</Ospite>" & vbCrLf
             End If
@@ -245,14 +245,14 @@ Partial Module SOLSANOR_RI_routine
                         df = ggTassa
                     End If
                     StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" & vbCrLf
-                    StrXML += "    <ValoreImpostaUnitaria>" & Chr(34) & Format(ValTassa, "0.00") & Chr(34) & "</ValoreImpostaUnitaria>" & vbCrLf
-                    StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                    StrXML += "    <ValoreImpostaUnitaria>" & Format(ValTassa, "0.00") & "</ValoreImpostaUnitaria>" & vbCrLf
+                    StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                     StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                     StrXML += "</Ospite>" & vbCrLf
                 Else
-                    StrXML += "    <CodiceImpostaSoggiorno>" & Chr(34) & CodTassa(RecCapo.Fields("CodIDS").Value) & Chr(34) & "</CodiceImpostaSoggiorno>" & vbCrLf
+                    StrXML += "    <CodiceImpostaSoggiorno>" & CodTassa(RecCapo.Fields("CodIDS").Value) & "</CodiceImpostaSoggiorno>" & vbCrLf
                     StrXML += "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" & vbCrLf
-                    StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                    StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                     StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                     StrXML += "</Ospite>" & vbCrLf
                 End If
@@ -325,14 +325,14 @@ Partial Module SOLSANOR_RI_routine
                     df = ggTassa
                 End If
                 StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" & vbCrLf
-                StrXML += "    <ValoreImpostaUnitaria>" & Chr(34) & Format(ValTassa, "0.00") & Chr(34) & "</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <ValoreImpostaUnitaria>" & Format(ValTassa, "0.00") & "</ValoreImpostaUnitaria>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 StrXML += "</Ospite>" & vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" & Chr(34) & CodTassa(RecCli.Fields("CodIDS").Value) & Chr(34) & "</CodiceImpostaSoggiorno>" & vbCrLf
+                StrXML += "    <CodiceImpostaSoggiorno>" & CodTassa(RecCli.Fields("CodIDS").Value) & "</CodiceImpostaSoggiorno>" & vbCrLf
                 StrXML += "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 StrXML += "</Ospite>" & vbCrLf
             End If
@@ -392,14 +392,14 @@ Partial Module SOLSANOR_RI_routine
                     df = ggTassa
                 End If
                 StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" & vbCrLf
-                StrXML += "    <ValoreImpostaUnitaria>" & Chr(34) & Format(ValTassa, "0.00") & Chr(34) & "</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <ValoreImpostaUnitaria>" & Format(ValTassa, "0.00") & "</ValoreImpostaUnitaria>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 StrXML += "</Ospite>" & vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" & Chr(34) & CodTassa(RecCli.Fields("CodIDS").Value) & Chr(34) & "</CodiceImpostaSoggiorno>" & vbCrLf
+                StrXML += "    <CodiceImpostaSoggiorno>" & CodTassa(RecCli.Fields("CodIDS").Value) & "</CodiceImpostaSoggiorno>" & vbCrLf
                 StrXML += "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 StrXML += "</Ospite>" & vbCrLf
             End If
@@ -464,14 +464,14 @@ Partial Module SOLSANOR_RI_routine
                         df = ggTassa
                     End If
                     StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" & vbCrLf
-                    StrXML += "    <ValoreImpostaUnitaria>" & Chr(34) & Format(ValTassa, "0.00") & Chr(34) & "</ValoreImpostaUnitaria>" & vbCrLf
-                    StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                    StrXML += "    <ValoreImpostaUnitaria>" & Format(ValTassa, "0.00") & "</ValoreImpostaUnitaria>" & vbCrLf
+                    StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                     StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                     StrXML += "</Ospite>" & vbCrLf
                 Else
-                    StrXML += "    <CodiceImpostaSoggiorno>" & Chr(34) & CodTassa(RecCapo.Fields("CodIDS").Value) & Chr(34) & "</CodiceImpostaSoggiorno>" & vbCrLf
+                    StrXML += "    <CodiceImpostaSoggiorno>" & CodTassa(RecCapo.Fields("CodIDS").Value) & "</CodiceImpostaSoggiorno>" & vbCrLf
                     StrXML += "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" & vbCrLf
-                    StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                    StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                     StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                     StrXML += "</Ospite>" & vbCrLf
                 End If
@@ -541,14 +541,14 @@ Partial Module SOLSANOR_RI_routine
                     df = ggTassa
                 End If
                 StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" & vbCrLf
-                StrXML += "    <ValoreImpostaUnitaria>" & Chr(34) & Format(ValTassa, "0.00") & Chr(34) & "</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <ValoreImpostaUnitaria>" & Format(ValTassa, "0.00") & "</ValoreImpostaUnitaria>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 StrXML += "</Ospite>" & vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" & Chr(34) & CodTassa(RecCli.Fields("CodIDS").Value) & Chr(34) & "</CodiceImpostaSoggiorno>" & vbCrLf
+                StrXML += "    <CodiceImpostaSoggiorno>" & CodTassa(RecCli.Fields("CodIDS").Value) & "</CodiceImpostaSoggiorno>" & vbCrLf
                 StrXML += "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" & vbCrLf
-                StrXML += "    <NottiImponibili>" & Chr(34) & df & Chr(34) & "</NottiImponibili>" & vbCrLf
+                StrXML += "    <NottiImponibili>" & df & "</NottiImponibili>" & vbCrLf
                 StrXML += "  </ImpostaDiSoggiorno>" & vbCrLf
                 StrXML += "</Ospite>" & vbCrLf
             End If

@@ -85,7 +85,7 @@ Partial Module SOLSANOR_RI_routine
         ' Assigned, not appended, so a previous run's XML held in the shared StrXML is discarded.
         ' The elements opened here are closed after both loops.
         StrXML = "<?xml version=" + Chr(34) + "1.0" + Chr(34) + " encoding=" + Chr(34) + "UTF-8" + Chr(34) + "?>" + vbCrLf +
-                        "<MTO_SchedineRQ xmlns:xs=" + Chr(34) + "http//www.w3.org/2001/XMLSchema" + Chr(34) + " xsi:schemaLocation=" + Chr(34) + "http://ws.webci.it/webci.xsd" + Chr(34) + " Version=" + Chr(34) + "1.0" + Chr(34) + " PrimaryLangID=" + Chr(34) + "it" + Chr(34) + ">" + vbCrLf +
+                        "<MTO_SchedineRQ xmlns:xs=" + Chr(34) + "http://www.w3.org/2001/XMLSchema" + Chr(34) + " xmlns:xsi=" + Chr(34) + "http://www.w3.org/2001/XMLSchema-instance" + Chr(34) + " xsi:schemaLocation=" + Chr(34) + "http://ws.webci.it/webci.xsd" + Chr(34) + " Version=" + Chr(34) + "1.0" + Chr(34) + " PrimaryLangID=" + Chr(34) + "it" + Chr(34) + ">" + vbCrLf +
                         "<POS>" + vbCrLf +
                         " <Source>" + vbCrLf +
                         "  <RequestorID Type = " + Chr(34) + "4" + Chr(34) + " ID = " + Chr(34) + IdSH + Chr(34) + " MessagePassword = " + Chr(34) + PwdSH + Chr(34) + "/>" + vbCrLf +
@@ -169,14 +169,14 @@ Partial Module SOLSANOR_RI_routine
                 End If
 
                 StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" + vbCrLf +
-                                "    <ValoreImpostaUnitaria>" + Chr(34) + Format(ValTassa, "0.00") + Chr(34) + "</ValoreImpostaUnitaria>" + vbCrLf +
-                                "    <NottiImponibili>" + Chr(34) + GGPres.ToString + Chr(34) + "</NottiImponibili>" + vbCrLf +
+                                "    <ValoreImpostaUnitaria>" + Format(ValTassa, "0.00") + "</ValoreImpostaUnitaria>" + vbCrLf +
+                                "    <NottiImponibili>" + GGPres.ToString + "</NottiImponibili>" + vbCrLf +
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +
                                 "</Ospite>" + vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" + Chr(34) + CodTassa(CInt(Rs.Fields("CodIDS").Value)) + Chr(34) + "</CodiceImpostaSoggiorno>" + vbCrLf +
+                StrXML += "    <CodiceImpostaSoggiorno>" + CodTassa(CInt(Rs.Fields("CodIDS").Value)) + "</CodiceImpostaSoggiorno>" + vbCrLf +
                                 "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" + vbCrLf +
-                                "    <NottiImponibili>" + Chr(34) + GGPres.ToString + Chr(34) + "</NottiImponibili>" + vbCrLf +
+                                "    <NottiImponibili>" + GGPres.ToString + "</NottiImponibili>" + vbCrLf +
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +
                                 "</Ospite>" + vbCrLf
             End If
@@ -247,14 +247,14 @@ Partial Module SOLSANOR_RI_routine
                 End If
 
                 StrXML += "    <CodiceImpostaSoggiorno></CodiceImpostaSoggiorno>" + vbCrLf +
-                                "    <ValoreImpostaUnitaria>" + Chr(34) + Format(ValTassa, "0.00") + Chr(34) + "</ValoreImpostaUnitaria>" + vbCrLf +
-                                "    <NottiImponibili>" + Chr(34) + GGPres.ToString + Chr(34) + "</NottiImponibili>" + vbCrLf +
+                                "    <ValoreImpostaUnitaria>" + Format(ValTassa, "0.00") + "</ValoreImpostaUnitaria>" + vbCrLf +
+                                "    <NottiImponibili>" + GGPres.ToString + "</NottiImponibili>" + vbCrLf +
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +
                                 "</Ospite>" + vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" + Chr(34) + CodTassa(CInt(Rs.Fields("CodIDS").Value)) + Chr(34) + "</CodiceImpostaSoggiorno>" + vbCrLf +
+                StrXML += "    <CodiceImpostaSoggiorno>" + CodTassa(CInt(Rs.Fields("CodIDS").Value)) + "</CodiceImpostaSoggiorno>" + vbCrLf +
                                 "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" + vbCrLf +
-                                "    <NottiImponibili>" + Chr(34) + GGPres.ToString + Chr(34) + "</NottiImponibili>" + vbCrLf +
+                                "    <NottiImponibili>" + GGPres.ToString + "</NottiImponibili>" + vbCrLf +
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +
                                 "</Ospite>" + vbCrLf
             End If

@@ -45,7 +45,7 @@ Partial Module SOLSANOR_RI_routine
         ' Setup values go into the XML attributes unescaped. A double quote, "&" or "<" in an id
         ' or password would make the request malformed.
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf _
-                & "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf _
+                & "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf _
                 & "<POS>" & vbCrLf _
                 & " <Source>" & vbCrLf _
                 & "  <RequestorID Type = ""4"" ID = """ & IdSH & """ MessagePassword = """ & PwdSH & """/>" & vbCrLf _
@@ -106,7 +106,7 @@ Partial Module SOLSANOR_RI_routine
         End If
 
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf _
-                & "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf _
+                & "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf _
                 & "<POS>" & vbCrLf _
                 & " <Source>" & vbCrLf _
                 & "  <RequestorID Type = ""4"" ID = """ & IdSH & """ MessagePassword = """ & PwdSH & """/>" & vbCrLf _
@@ -164,7 +164,7 @@ Partial Module SOLSANOR_RI_routine
         End If
 
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf _
-                & "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf _
+                & "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf _
                 & "<POS>" & vbCrLf _
                 & " <Source>" & vbCrLf _
                 & "  <RequestorID Type = ""4"" ID = """ & IdSH & """ MessagePassword = """ & PwdSH & """/>" & vbCrLf _

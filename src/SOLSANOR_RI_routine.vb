@@ -61,7 +61,7 @@ Partial Module SOLSANOR_RI_routine
         While Not EOF(i)
             err1 = 0
             If Left(strRiga, 1) = "[" Then 'E' 1 tabella
-                strTab = Mid(strRiga, 2, InStr(strRiga, "]") - 6)
+                strTab = Mid(strRiga, 2, InStr(strRiga, "]") - 2)
                 If PK > "" Then 'test per PK
                     db.TableDefs.Append(td)
                 Else
@@ -244,7 +244,7 @@ err_creatbl:
             Exit Sub
         End If
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf &
-            "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf &
+            "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf &
             "<POS>" & vbCrLf &
             " <Source>" & vbCrLf &
             "  <RequestorID Type = ""4"" ID = """ & IdSH & """ MessagePassword = """ & PwdSH & """/>" & vbCrLf &
@@ -292,7 +292,7 @@ err_creatbl:
             Exit Sub
         End If
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf &
-            "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf &
+            "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf &
             "<POS>" & vbCrLf &
             " <Source>" & vbCrLf &
             "  <RequestorID Type = ""4"" ID = """ & IdSH & """ MessagePassword = """ & PwdSH & """/>" & vbCrLf &
@@ -340,7 +340,7 @@ err_creatbl:
             Exit Sub
         End If
         StrXML = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf &
-            "<MTO_SchedineRQ xmlns:xs=""http//www.w3.org/2001/XMLSchema"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf &
+            "<MTO_SchedineRQ xmlns:xs=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ws.webci.it/webci.xsd"" Version=""1.0"" PrimaryLangID=""it"">" & vbCrLf &
             "<POS>" & vbCrLf &
             " <Source>" & vbCrLf &
             "  <RequestorID Type = ""4"" ID = """ & IdSH & """ MessagePassword = """ & PwdSH & """/>" & vbCrLf &

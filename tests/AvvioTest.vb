@@ -20,10 +20,10 @@ Public Class AvvioTest
     <Fact>
     Public Sub UnaNuovaCreazioneCompletaIlDatabaseDallaDefinizione()
         Directory.CreateDirectory("PROVA")
-        File.WriteAllText("PROVA/Prova.DBT", "Prova" & vbCrLf & "[Clienti.TAB]" & vbCrLf & "1,Codice,4,0," & vbCrLf & "2,Nome,10,50,")
+        File.WriteAllText("PROVA/Prova.DBT", "Prova" & vbCrLf & "[Clienti]" & vbCrLf & "1,Codice,4,0," & vbCrLf & "2,Nome,10,50,")
         CreazioneDatabase("PROVA\Prova")
         Inserisci("Prova.MDB", "Clienti", "Codice", 7, "Nome", "Rossi")
-        File.AppendAllText("PROVA/Prova.DBT", vbCrLf & "3,Citta,10,50," & vbCrLf & "[Camere.TAB]" & vbCrLf & "1,Numero,10,10,")
+        File.AppendAllText("PROVA/Prova.DBT", vbCrLf & "3,Citta,10,50," & vbCrLf & "[Camere]" & vbCrLf & "1,Numero,10,10,")
         CreazioneDatabase("PROVA\Prova")
         Inserisci("Prova.MDB", "Camere", "Numero", "101")
         Assert.Equal({"7|Rossi|"}, Leggi("Prova.MDB", "Clienti", "Codice = 7", "Codice", "Nome", "Citta"))

@@ -24,17 +24,10 @@ Public Class InviiTest
         Finestra.DateTimePicker2.Value = Al
     End Sub
 
-    ' Il messaggio mostrato in TextBox5, letto coi nomi come sono (il prefisso xsi non è dichiarato).
-    Private Function Richiesta() As XmlDocument
-        Dim Doc As New XmlDocument
-        Doc.Load(New XmlTextReader(New StringReader(Finestra.TextBox5.Text)) With {.Namespaces = False})
-        Return Doc
-    End Function
-
     ' Per ogni Ospite del messaggio: Id, tipo, partenza, codici dei luoghi e dello stato, imposta.
     Private Function Ospiti() As List(Of String)
         Dim Doc As New XmlDocument
-        Doc.Load(New XmlTextReader(New StringReader(Finestra.TextBox5.Text)) With {.Namespaces = False})
+        Doc.LoadXml(Finestra.TextBox5.Text)
         Return Doc.SelectNodes("//Ospite").Cast(Of XmlElement)().Select(Function(o) o.GetAttribute("Id") & ":" & o.GetAttribute("TipoAlloggiato") & "|" &
             String.Join("|", o.SelectNodes("DataDiPartenza|.//@CodiceComune|.//@Provincia|.//@Stato|.//CodiceImpostaSoggiorno|.//ValoreImpostaUnitaria|.//NottiImponibili").Cast(Of XmlNode)().Select(Function(n) n.InnerText))).ToList()
     End Function
@@ -65,14 +58,14 @@ Public Class InviiTest
 
         Finestra.Button8.PerformClick()
 
-        Assert.Equal({"24000001:17|2024-01-15|013075|013|100000100|013075|013|100000100|100000100||""2.50""|""3""",
-                      "24000002:19|2024-01-12|100000216|100000216|100000216|""E1""|0.00|""2""",
-                      "24000005:18|2024-01-26|100000216|100000216|100000216|""""|0.00|""1""",
-                      "24000006:20|2024-01-26|100000216|100000216|100000216|""""|0.00|""1""",
-                      "24000003:16|2024-01-21|100000216|100000216|100000216||""2.50""|""1""",
-                      "24000010:17|2024-01-14|100000216|100000216|100000216|""E1""|0.00|""2""",
-                      "24000011:19|2024-01-14|100000216|100000216|100000216|""""|0.00|""2""",
-                      "24000012:16|2024-01-18|100000216|100000216|100000216|""""|0.00|""3"""}, Ospiti())
+        Assert.Equal({"24000001:17|2024-01-15|013075|013|100000100|013075|013|100000100|100000100||2.50|3",
+                      "24000002:19|2024-01-12|100000216|100000216|100000216|E1|0.00|2",
+                      "24000005:18|2024-01-26|100000216|100000216|100000216||0.00|1",
+                      "24000006:20|2024-01-26|100000216|100000216|100000216||0.00|1",
+                      "24000003:16|2024-01-21|100000216|100000216|100000216||2.50|1",
+                      "24000010:17|2024-01-14|100000216|100000216|100000216|E1|0.00|2",
+                      "24000011:19|2024-01-14|100000216|100000216|100000216||0.00|2",
+                      "24000012:16|2024-01-18|100000216|100000216|100000216||0.00|3"}, Ospiti())
         Assert.Contains("<Gruppo IdGruppo=""240000010"">" & vbCrLf & "<Ospite Id = ""24000001""", Finestra.TextBox5.Text)
         Assert.Contains("<Gruppo IdGruppo=""240000100"">" & vbCrLf & "<Ospite Id = ""24000010""", Finestra.TextBox5.Text)
         Assert.Contains("<Gruppo IdGruppo=""240000050"">" & vbCrLf & "<Ospite Id = ""24000005""", Finestra.TextBox5.Text)
@@ -91,7 +84,7 @@ Public Class InviiTest
 
         Finestra.Button9.PerformClick()
 
-        Assert.Equal({"24000021:16|2024-02-05| | | |""""|0.00|""4""", "24000023:16|2024-02-06| | | |""""|0.00|""3"""}, Ospiti())
+        Assert.Equal({"24000021:16|2024-02-05| | | ||0.00|4", "24000023:16|2024-02-06| | | ||0.00|3"}, Ospiti())
         Assert.Contains("<Aggiornamento CodiceEsercizio = ""CLI001"" >", Finestra.TextBox5.Text)
         Assert.Equal(2, Esiti())
     End Sub

@@ -16,5 +16,7 @@ Public Class RoutineTest
     Public Sub CognomeDivideIlNomeAgliUltimiSpazi()
         Assert.Equal({"CC", "AA BB", "BB", "AA"}, {0, 1, 2, 3}.Select(Function(p) Cognome("AA BB CC", p)))
         Assert.Equal("", Cognome("   ", 3))
+        Assert.Equal({"ROSSI", "", "", ""}, {0, 1, 2, 3}.Select(Function(p) Cognome("ROSSI", p)))
+        Assert.Equal("COMO", Cognome("COMO CO", 2))
     End Sub
 End Class

@@ -41,8 +41,7 @@ Public Module ServizioWeb
     Public Function Rispondi(Richiesta As String) As String
         Dim Doc As New XmlDocument
         Try
-            ' The program's messages use an undeclared xsi prefix: names are read as they stand.
-            Doc.Load(New XmlTextReader(New StringReader(Richiesta)) With {.Namespaces = False})
+            Doc.LoadXml(Richiesta)
         Catch ex As XmlException
             Return Involucro("Errore", "<Messaggio>" & Security.SecurityElement.Escape(ex.Message) & "</Messaggio>" & vbCrLf)
         End Try
