@@ -114,17 +114,17 @@ Partial Module SOLSANOR_RI_routine
 
             ' The guest Id combines NumeroProgressivo with characters 3-4 of DataArrivo, the
             ' two-digit year of a "yyyymmdd" value.
-            StrXML &= "<Ospite Id = " + Chr(34) + IdCliente(CInt(Rs.Fields("NumeroProgressivo").Value), Mid(CStr(Rs.Fields("DataArrivo").Value), 3, 2)) + Chr(34) + " IdCamera=" + Chr(34) & Rs.Fields("NumeroCamera").Value & Chr(34) & " TipoAlloggiato=" &
+            StrXML &= "<Ospite Id = " + Chr(34) + IdCliente(Rs.Fields("NumeroProgressivo").Value, Mid(Rs.Fields("DataArrivo").Value, 3, 2)) + Chr(34) + " IdCamera=" + Chr(34) & Rs.Fields("NumeroCamera").Value & Chr(34) & " TipoAlloggiato=" &
                             Chr(34) & TipoAll(Rs) & Chr(34) & ">" & vbCrLf &
-                        "  <DataDiArrivo>" & Mid(CStr(Rs.Fields("DataArrivo").Value), 1, 4) & "-" & Mid(CStr(Rs.Fields("DataArrivo").Value), 5, 2) & "-" & Mid(CStr(Rs.Fields("DataArrivo").Value), 7, 2) & "</DataDiArrivo>" & vbCrLf &
-                        "  <DataDiPartenza>" & Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 1, 4) & "-" & Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 5, 2) & "-" & Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 7, 2) & "</DataDiPartenza>" & vbCrLf &
+                        "  <DataDiArrivo>" & Mid(Rs.Fields("DataArrivo").Value, 1, 4) & "-" & Mid(Rs.Fields("DataArrivo").Value, 5, 2) & "-" & Mid(Rs.Fields("DataArrivo").Value, 7, 2) & "</DataDiArrivo>" & vbCrLf &
+                        "  <DataDiPartenza>" & Mid(Rs.Fields("DataPartenzaReale").Value, 1, 4) & "-" & Mid(Rs.Fields("DataPartenzaReale").Value, 5, 2) & "-" & Mid(Rs.Fields("DataPartenzaReale").Value, 7, 2) & "</DataDiPartenza>" & vbCrLf &
                         "  <Provenienza>" & vbCrLf
             ' Stato "I" selects the Italian element with its fixed state code; any other value is
             ' mapped through CodStato.
             If Rs.Fields("Stato").Value = "I" Then
-                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(CStr(Rs.Fields("Residenza").Value)) + Chr(34) + " Provincia=" + Chr(34) + CodProv(CStr(Rs.Fields("Provincia").Value)) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(Rs.Fields("Residenza").Value) + Chr(34) + " Provincia=" + Chr(34) + CodProv(Rs.Fields("Provincia").Value) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
             Else
-                StrXML += "    <Estero Stato=" + Chr(34) + CodStato(CStr(Rs.Fields("Stato").Value)) + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Estero Stato=" + Chr(34) + CodStato(Rs.Fields("Stato").Value) + Chr(34) + "/>" + vbCrLf
             End If
 
             StrXML += "  </Provenienza>" + vbCrLf
@@ -135,18 +135,18 @@ Partial Module SOLSANOR_RI_routine
                 StrXML += "  <Sesso>2</Sesso>" + vbCrLf
             End If
 
-            StrXML += "  <DataDiNascita>" + Mid(CStr(Rs.Fields("DataNascita").Value), 1, 4) + "-" + Mid(CStr(Rs.Fields("DataNascita").Value), 5, 2) + "-" + Mid(CStr(Rs.Fields("DataNascita").Value), 7, 2) + "</DataDiNascita>" + vbCrLf +
+            StrXML += "  <DataDiNascita>" + Mid(Rs.Fields("DataNascita").Value, 1, 4) + "-" + Mid(Rs.Fields("DataNascita").Value, 5, 2) + "-" + Mid(Rs.Fields("DataNascita").Value, 7, 2) + "</DataDiNascita>" + vbCrLf +
                         "  <Nascita>" + vbCrLf
             ' A birthplace ending in " I" is treated as Italian and split with Cognome into place
             ' and province; otherwise it is looked up as a foreign state.
             If Right(Rs.Fields("LuogoNascita").Value.ToString, 2) = " I" Then
-                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(Cognome(CStr(Rs.Fields("LuogoNascita").Value), 3)) + Chr(34) + " Provincia=" + Chr(34) + CodProv(Cognome(CStr(Rs.Fields("LuogoNascita").Value), 2)) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(Cognome(Rs.Fields("LuogoNascita").Value, 3)) + Chr(34) + " Provincia=" + Chr(34) + CodProv(Cognome(Rs.Fields("LuogoNascita").Value, 2)) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
             Else
-                StrXML += "    <Estero Stato=" + Chr(34) + CodStato1(Cognome(CStr(Rs.Fields("LuogoNascita").Value), 3)) + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Estero Stato=" + Chr(34) + CodStato1(Cognome(Rs.Fields("LuogoNascita").Value, 3)) + Chr(34) + "/>" + vbCrLf
             End If
 
             StrXML += "  </Nascita>" + vbCrLf +
-                        "  <Cittadinanza Stato = " + Chr(34) + CodStato(CStr(Rs.Fields("Nazione").Value)) + Chr(34) + " />" + vbCrLf +
+                        "  <Cittadinanza Stato = " + Chr(34) + CodStato(Rs.Fields("Nazione").Value) + Chr(34) + " />" + vbCrLf +
                         "  <CampiStatistici>" + vbCrLf +
                         "    <TipoTurismo></TipoTurismo>" + vbCrLf +
                         "    <MezzoDiTrasporto></MezzoDiTrasporto>" + vbCrLf +
@@ -156,8 +156,8 @@ Partial Module SOLSANOR_RI_routine
 
             ' Nights are whole days between arrival and real departure, e.g. arrival on the 1st
             ' and departure on the 4th give 3; leaving on the arrival day gives 0.
-            GGPres = CInt(DateDiff("d", Mid(CStr(Rs.Fields("DataArrivo").Value), 1, 4) + "/" + Mid(CStr(Rs.Fields("DataArrivo").Value), 5, 2) + "/" + Mid(CStr(Rs.Fields("DataArrivo").Value), 7, 2),
-                                    Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 1, 4) + "/" + Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 5, 2) + "/" + Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 7, 2)))
+            GGPres = DateDiff("d", Mid(Rs.Fields("DataArrivo").Value, 1, 4) + "/" + Mid(Rs.Fields("DataArrivo").Value, 5, 2) + "/" + Mid(Rs.Fields("DataArrivo").Value, 7, 2),
+                                    Mid(Rs.Fields("DataPartenzaReale").Value, 1, 4) + "/" + Mid(Rs.Fields("DataPartenzaReale").Value, 5, 2) + "/" + Mid(Rs.Fields("DataPartenzaReale").Value, 7, 2))
 
             ' Only guests whose CodIDS equals TipoTassa are charged: nights are capped at ggTassa
             ' (a stay of 8 with ggTassa 5 reports 5) and priced at ValTassa. Other guests get
@@ -174,7 +174,7 @@ Partial Module SOLSANOR_RI_routine
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +
                                 "</Ospite>" + vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" + CodTassa(CInt(Rs.Fields("CodIDS").Value)) + "</CodiceImpostaSoggiorno>" + vbCrLf +
+                StrXML += "    <CodiceImpostaSoggiorno>" + CodTassa(Rs.Fields("CodIDS").Value) + "</CodiceImpostaSoggiorno>" + vbCrLf +
                                 "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" + vbCrLf +
                                 "    <NottiImponibili>" + GGPres.ToString + "</NottiImponibili>" + vbCrLf +
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +
@@ -202,15 +202,15 @@ Partial Module SOLSANOR_RI_routine
             SOLSANOR_RiceistatDT.Label4.Text = contatore.ToString + " di " + ric.ToString
             SOLSANOR_RiceistatDT.Label4.Refresh()
 
-            StrXML &= "<Ospite Id = " + Chr(34) + IdCliente(CInt(Rs.Fields("NumeroProgressivo").Value), Mid(CStr(Rs.Fields("DataArrivo").Value), 3, 2)) + Chr(34) + " IdCamera=" + Chr(34) & Rs.Fields("NumeroCamera").Value & Chr(34) & " TipoAlloggiato=" &
+            StrXML &= "<Ospite Id = " + Chr(34) + IdCliente(Rs.Fields("NumeroProgressivo").Value, Mid(Rs.Fields("DataArrivo").Value, 3, 2)) + Chr(34) + " IdCamera=" + Chr(34) & Rs.Fields("NumeroCamera").Value & Chr(34) & " TipoAlloggiato=" &
                             Chr(34) & TipoAll(Rs) & Chr(34) & ">" & vbCrLf &
-                        "  <DataDiArrivo>" & Mid(CStr(Rs.Fields("DataArrivo").Value), 1, 4) & "-" & Mid(CStr(Rs.Fields("DataArrivo").Value), 5, 2) & "-" & Mid(CStr(Rs.Fields("DataArrivo").Value), 7, 2) & "</DataDiArrivo>" & vbCrLf &
-                        "  <DataDiPartenza>" & Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 1, 4) & "-" & Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 5, 2) & "-" & Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 7, 2) & "</DataDiPartenza>" & vbCrLf &
+                        "  <DataDiArrivo>" & Mid(Rs.Fields("DataArrivo").Value, 1, 4) & "-" & Mid(Rs.Fields("DataArrivo").Value, 5, 2) & "-" & Mid(Rs.Fields("DataArrivo").Value, 7, 2) & "</DataDiArrivo>" & vbCrLf &
+                        "  <DataDiPartenza>" & Mid(Rs.Fields("DataPartenzaReale").Value, 1, 4) & "-" & Mid(Rs.Fields("DataPartenzaReale").Value, 5, 2) & "-" & Mid(Rs.Fields("DataPartenzaReale").Value, 7, 2) & "</DataDiPartenza>" & vbCrLf &
                         "  <Provenienza>" & vbCrLf
             If Rs.Fields("Stato").Value = "I" Then
-                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(CStr(Rs.Fields("Residenza").Value)) + Chr(34) + " Provincia=" + Chr(34) + CodProv(CStr(Rs.Fields("Provincia").Value)) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(Rs.Fields("Residenza").Value) + Chr(34) + " Provincia=" + Chr(34) + CodProv(Rs.Fields("Provincia").Value) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
             Else
-                StrXML += "    <Estero Stato=" + Chr(34) + CodStato(CStr(Rs.Fields("Stato").Value)) + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Estero Stato=" + Chr(34) + CodStato(Rs.Fields("Stato").Value) + Chr(34) + "/>" + vbCrLf
             End If
 
             StrXML += "  </Provenienza>" + vbCrLf
@@ -220,16 +220,16 @@ Partial Module SOLSANOR_RI_routine
                 StrXML += "  <Sesso>2</Sesso>" + vbCrLf
             End If
 
-            StrXML += "  <DataDiNascita>" + Mid(CStr(Rs.Fields("DataNascita").Value), 1, 4) + "-" + Mid(CStr(Rs.Fields("DataNascita").Value), 5, 2) + "-" + Mid(CStr(Rs.Fields("DataNascita").Value), 7, 2) + "</DataDiNascita>" + vbCrLf +
+            StrXML += "  <DataDiNascita>" + Mid(Rs.Fields("DataNascita").Value, 1, 4) + "-" + Mid(Rs.Fields("DataNascita").Value, 5, 2) + "-" + Mid(Rs.Fields("DataNascita").Value, 7, 2) + "</DataDiNascita>" + vbCrLf +
                         "  <Nascita>" + vbCrLf
             If Right(Rs.Fields("LuogoNascita").Value.ToString, 2) = " I" Then
-                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(Cognome(CStr(Rs.Fields("LuogoNascita").Value), 3)) + Chr(34) + " Provincia=" + Chr(34) + CodProv(Cognome(CStr(Rs.Fields("LuogoNascita").Value), 2)) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Italia CodiceComune = " + Chr(34) + CodComune1(Cognome(Rs.Fields("LuogoNascita").Value, 3)) + Chr(34) + " Provincia=" + Chr(34) + CodProv(Cognome(Rs.Fields("LuogoNascita").Value, 2)) + Chr(34) + " Stato=" + Chr(34) + "100000100" + Chr(34) + "/>" + vbCrLf
             Else
-                StrXML += "    <Estero Stato=" + Chr(34) + CodStato1(Cognome(CStr(Rs.Fields("LuogoNascita").Value), 3)) + Chr(34) + "/>" + vbCrLf
+                StrXML += "    <Estero Stato=" + Chr(34) + CodStato1(Cognome(Rs.Fields("LuogoNascita").Value, 3)) + Chr(34) + "/>" + vbCrLf
             End If
 
             StrXML += "  </Nascita>" + vbCrLf +
-                        "  <Cittadinanza Stato = " + Chr(34) + CodStato(CStr(Rs.Fields("Nazione").Value)) + Chr(34) + " />" + vbCrLf +
+                        "  <Cittadinanza Stato = " + Chr(34) + CodStato(Rs.Fields("Nazione").Value) + Chr(34) + " />" + vbCrLf +
                         "  <CampiStatistici>" + vbCrLf +
                         "    <TipoTurismo></TipoTurismo>" + vbCrLf +
                         "    <MezzoDiTrasporto></MezzoDiTrasporto>" + vbCrLf +
@@ -237,8 +237,8 @@ Partial Module SOLSANOR_RI_routine
                         "  </CampiStatistici>" + vbCrLf +
                         "  <ImpostaDiSoggiorno>" + vbCrLf
 
-            GGPres = CInt(DateDiff("d", Mid(CStr(Rs.Fields("DataArrivo").Value), 1, 4) + "/" + Mid(CStr(Rs.Fields("DataArrivo").Value), 5, 2) + "/" + Mid(CStr(Rs.Fields("DataArrivo").Value), 7, 2),
-                                    Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 1, 4) + "/" + Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 5, 2) + "/" + Mid(CStr(Rs.Fields("DataPartenzaReale").Value), 7, 2)))
+            GGPres = DateDiff("d", Mid(Rs.Fields("DataArrivo").Value, 1, 4) + "/" + Mid(Rs.Fields("DataArrivo").Value, 5, 2) + "/" + Mid(Rs.Fields("DataArrivo").Value, 7, 2),
+                                    Mid(Rs.Fields("DataPartenzaReale").Value, 1, 4) + "/" + Mid(Rs.Fields("DataPartenzaReale").Value, 5, 2) + "/" + Mid(Rs.Fields("DataPartenzaReale").Value, 7, 2))
 
             If Rs.Fields("CodIDS").Value = TipoTassa Then
 
@@ -252,7 +252,7 @@ Partial Module SOLSANOR_RI_routine
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +
                                 "</Ospite>" + vbCrLf
             Else
-                StrXML += "    <CodiceImpostaSoggiorno>" + CodTassa(CInt(Rs.Fields("CodIDS").Value)) + "</CodiceImpostaSoggiorno>" + vbCrLf +
+                StrXML += "    <CodiceImpostaSoggiorno>" + CodTassa(Rs.Fields("CodIDS").Value) + "</CodiceImpostaSoggiorno>" + vbCrLf +
                                 "    <ValoreImpostaUnitaria>0.00</ValoreImpostaUnitaria>" + vbCrLf +
                                 "    <NottiImponibili>" + GGPres.ToString + "</NottiImponibili>" + vbCrLf +
                                 "  </ImpostaDiSoggiorno>" + vbCrLf +

@@ -133,9 +133,8 @@ err_creatbl:
 
         'Set the Method property of the request to POST.
         request.Method = "POST"
-        ' Create POST data and convert it to a byte array.
-        Dim postData As String = StrXML
-        Dim byteArray() As Byte = Encoding.UTF8.GetBytes(postData)
+        ' Convert the POST data to a byte array.
+        Dim byteArray() As Byte = Encoding.UTF8.GetBytes(StrXML)
 
         ' Set the ContentType property of the WebRequest.
         request.ContentType = "text/xml"
