@@ -122,7 +122,7 @@ Public Class SOLSANOR_RI_ParImp
             End While
             Db1.Close()
         Else
-            MsgBox("Dati incompleti, registrazione non effettuata!", 16, "Salva modifiche")
+            MsgBox("Dati incompleti, registrazione non effettuata!", MsgBoxStyle.Critical, "Salva modifiche")
         End If
 
     End Sub

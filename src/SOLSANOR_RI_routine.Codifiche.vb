@@ -70,7 +70,7 @@ Partial Module SOLSANOR_RI_routine
                     ' stores 0.
                     Rs1.Fields("IdMezzi").Value = Val(Id)
                     Rs1.Fields("Description").Value = Des
-                    Rs1.Update(1, False)
+                    Rs1.Update()
                     pos = InStr(pos + 1, Testo, "<MezzoDiTrasporto>")
                 End While
 
@@ -96,7 +96,7 @@ Partial Module SOLSANOR_RI_routine
                     Rs1.Fields("NumeroHotel").Value = 1
                     Rs1.Fields("IdTipoTur").Value = Val(Id)
                     Rs1.Fields("Description").Value = Des
-                    Rs1.Update(1, False)
+                    Rs1.Update()
                     pos = InStr(pos + 1, Testo, "<TipoTurismo>")
                 End While
             Case "TP"
@@ -121,7 +121,7 @@ Partial Module SOLSANOR_RI_routine
                     Rs1.Fields("NumeroHotel").Value = 1
                     Rs1.Fields("IdTipoPre").Value = Val(Id)
                     Rs1.Fields("Description").Value = Des
-                    Rs1.Update(1, False)
+                    Rs1.Update()
                     pos = InStr(pos + 1, Testo, "<TipoPrenotazione>")
                 End While
             Case "ST"
@@ -148,7 +148,7 @@ Partial Module SOLSANOR_RI_routine
                     Rs1.Fields("NumeroHotel").Value = 1
                     Rs1.Fields("IdStato").Value = Id
                     Rs1.Fields("Description").Value = Des
-                    Rs1.Update(1, False)
+                    Rs1.Update()
                     pos = InStr(pos + 1, Testo, "<Residenza>")
                 End While
 
@@ -193,7 +193,7 @@ Partial Module SOLSANOR_RI_routine
                     Rs1.Fields("Description").Value = Des
                     Rs1.Fields("CodProv").Value = Des1
                     Rs1.Fields("Prov").Value = Des2
-                    Rs1.Update(1, False)
+                    Rs1.Update()
 
                     pos = InStr(pos + 1, Testo, "<Residenza>")
                 End While
@@ -253,7 +253,7 @@ Partial Module SOLSANOR_RI_routine
                     ' 0.
                     Rs1.Fields("CodVoce").Value = 0
                     Rs1.Fields("DescVoce").Value = " "
-                    Rs1.Update(1, False)
+                    Rs1.Update()
                     pos = InStr(pos + 1, Testo, "<Regola>")
                 End While
         End Select

@@ -293,7 +293,7 @@ Public Class Recordset
     End Sub
 
     ' A new record joins the end of the dynaset; the current record stays where it was.
-    Public Sub Update(Optional UpdateType As Integer = 1, Optional Force As Boolean = False)
+    Public Sub Update()
         If Buffer Is Nothing Then Throw New COMException("Update o CancelUpdate senza AddNew o Edit.", &H800A0BCC)
         Dim Nomi As New List(Of String)
         Dim Valori As New List(Of Object)
