@@ -316,14 +316,14 @@ Partial Module SOLSANOR_RI_routine
         Db3.Close()
     End Function
 
-    Public Function CodStato(ByVal IdStato As String) As String
+    Public Function CodStato(ByVal SiglaStato As String) As String
         Dim Db3 As Database
         Dim Rs3 As Recordset
 
         Db3 = DAODBEngine_definst.Workspaces(0).OpenDatabase(VB.Environ("SHDATI") & "Comuni.mdb")
         Rs3 = Db3.OpenRecordset("CodiciVari", RecordsetTypeEnum.dbOpenDynaset)
         ' Tipo 0 rows of CodiciVari hold states.
-        Rs3.FindFirst("Tipo = 0 and Sigla = '" & Replace(IdStato, "'", "''") & "'")
+        Rs3.FindFirst("Tipo = 0 and Sigla = '" & Replace(SiglaStato, "'", "''") & "'")
         If Rs3.NoMatch = False Then
             CodStato = Rs3.Fields("CodicePS").Value
         Else
@@ -336,13 +336,13 @@ Partial Module SOLSANOR_RI_routine
     ''' Searches Comuni by municipality name first. If there is no match, it falls back to Tipo 3
     ''' rows of CodiciVari in Comuni.mdb. A single space means neither table matched.
     ''' </summary>
-    Public Function CodComune1(ByVal IdComune As String) As String
+    Public Function CodComune1(ByVal NomeComune As String) As String
         Dim Db3 As Database
         Dim Rs3 As Recordset
 
         Db3 = DAODBEngine_definst.Workspaces(0).OpenDatabase(VB.Environ("SHDATI") & "SOLSANOR_RiceIstat.mdb")
         Rs3 = Db3.OpenRecordset("Comuni", RecordsetTypeEnum.dbOpenDynaset)
-        Rs3.FindFirst("Description = '" & Replace(IdComune, "'", "''") & "'")
+        Rs3.FindFirst("Description = '" & Replace(NomeComune, "'", "''") & "'")
         If Rs3.NoMatch = False Then
             CodComune1 = Rs3.Fields("IdComune").Value
             Db3.Close()
@@ -352,7 +352,7 @@ Partial Module SOLSANOR_RI_routine
             Db3.Close()
             Db3 = DAODBEngine_definst.Workspaces(0).OpenDatabase(VB.Environ("SHDATI") & "Comuni.mdb")
             Rs3 = Db3.OpenRecordset("CodiciVari", RecordsetTypeEnum.dbOpenDynaset)
-            Rs3.FindFirst("Tipo = 3 and Descrizione = '" & Replace(IdComune, "'", "''") & "'")
+            Rs3.FindFirst("Tipo = 3 and Descrizione = '" & Replace(NomeComune, "'", "''") & "'")
             If Rs3.NoMatch = False Then
                 CodComune1 = Rs3.Fields("CodicePS").Value
             Else
