@@ -37,7 +37,7 @@ Partial Module SOLSANOR_RI_routine
                 Cam2 = LineInput(nf)
                 FileClose(nf)
             Else
-                MsgBox("Il file di setup '" & "SOLSANOR_RI_Setup" & Val(Left(SOLSANOR_RiceistatDT.ComboBox1.Text, 3)) & ".txt' non è stato creato nella cartella 'IMPOSTAZIONI'!", MsgBoxStyle.Critical, "Errore setup")
+                MsgBox("Il file di setup 'SOLSANOR_RI_Setup" & Val(Left(SOLSANOR_RiceistatDT.ComboBox1.Text, 3)) & ".txt' non è stato creato nella cartella 'IMPOSTAZIONI'!", MsgBoxStyle.Critical, "Errore setup")
                 Exit Sub
             End If
         End If
